@@ -1,0 +1,62 @@
+namespace Quarilix.InfoRetrieval.DataAccess
+{
+	
+	public partial class daSQLInfoRetrieval : System.ComponentModel.Component
+	{
+		/// <summary>
+		/// Constructing this component opens a database connection, so a bad setting or an
+		/// unreachable server throws here.
+		/// </summary>
+		public daSQLInfoRetrieval()
+		{
+			oCommand = new System.Data.SqlClient.SqlCommand();
+			
+			//This call is required by the Component Designer.
+			InitializeComponent();
+
+			//Build Connection
+			oCommand.Connection = this.BuildDBConn();
+			
+		}
+
+		private void InitializeComponent()
+		{
+			components = new System.ComponentModel.Container();
+		}
+		
+		private System.Data.SqlClient.SqlConnection BuildDBConn()	
+		{			
+			System.Data.SqlClient.SqlConnection oDBConn = new System.Data.SqlClient.SqlConnection();
+			//Configuration
+			string connString;
+			// This returns null when the appSettings key is absent, and Open then fails.
+			connString = System.Configuration.ConfigurationSettings.AppSettings.Get("IRConnectionString");
+			
+			//Connection Propertiess
+			oDBConn.ConnectionString=connString;
+			
+			//Connection
+			oDBConn.Open();
+			return oDBConn;
+		}
+
+
+		public System.Data.DataSet GetDataSet( string SQLCommand,string DataSetName)
+		{
+			//created to ADO data adpater
+			System.Data.SqlClient.SqlDataAdapter daSQLAdapter = new System.Data.SqlClient.SqlDataAdapter();
+			//created data set
+			System.Data.DataSet dsDataSet = new System.Data.DataSet();
+
+			oCommand.CommandText=SQLCommand;
+
+			daSQLAdapter.SelectCommand=oCommand;
+			// DataSetName becomes the name of the table that Fill creates inside the returned set.
+			// The connection is already open, so Fill leaves it open afterwards.
+			daSQLAdapter.Fill(dsDataSet,DataSetName);
+
+			return dsDataSet;
+		}
+
+	}
+}
