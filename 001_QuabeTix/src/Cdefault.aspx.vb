@@ -57,7 +57,7 @@ Public Class Cdefault
         ' is compared with the Category column.
         HyperLink2.NavigateUrl = "Locations.aspx?Cat=Hardware+Stores&State=" & txtState.Text & "&City=" & txtCity.Text
 
-        HyperLink3.NavigateUrl = "Locations.aspx?Cat=Groceries+Stores&State=" & txtState.Text & "&City=" & txtCity.Text
+        HyperLink3.NavigateUrl = "Locations.aspx?Cat=Groceries&State=" & txtState.Text & "&City=" & txtCity.Text
 
         ' No Cat parameter here, because Neighbourhood filters only on State and City.
         HyperLink4.NavigateUrl = "Neighbourhood.aspx?State=" & txtState.Text & "&City=" & txtCity.Text

@@ -58,5 +58,23 @@ namespace Quarilix.InfoRetrieval.DataAccess
 			return dsDataSet;
 		}
 
+		/// <summary>
+		/// GetDataSet with parameters: ParameterValues[i] is bound to the SQL's ParameterNames[i]. The
+		/// parameters are cleared again afterwards, since the command is shared by every call.
+		/// </summary>
+		public System.Data.DataSet GetDataSet(string SQLCommand, string DataSetName, string[] ParameterNames, object[] ParameterValues)
+		{
+			for (int i = 0; i < ParameterNames.Length; i++)
+				oCommand.Parameters.AddWithValue(ParameterNames[i], ParameterValues[i]);
+			try
+			{
+				return GetDataSet(SQLCommand, DataSetName);
+			}
+			finally
+			{
+				oCommand.Parameters.Clear();
+			}
+		}
+
 	}
 }

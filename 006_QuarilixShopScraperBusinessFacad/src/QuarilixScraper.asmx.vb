@@ -86,9 +86,9 @@ Public Class QuarilixScraper
 
             'Iterate through each category in our default city
             Dim lCatIdx As Byte
-            Dim lAddIdx As Byte
-            ' A Length above 256, or an empty array giving CByte(-1), makes CByte throw
-            ' OverflowException, which ends in the Catch block.
+            Dim lAddIdx As Integer
+            ' A Length above 256 makes CByte throw OverflowException, which ends in the Catch
+            ' block. A category without addresses gives an empty element.
             For lCatIdx = DEFAULT_CATEGORY_INDEX To CByte(lListOfCategories.Length - 1)
                 ' Nothing entries are skipped, so no element is written for them.
                 If lListOfCategories(lCatIdx) Is Nothing = False Then
@@ -98,7 +98,7 @@ Public Class QuarilixScraper
 
                     'Iterate through each addresses to construct our XML document.
                     For lAddIdx = DEFAULT_CATEGORY_INDEX To _
-                        CByte(lListOfCategories(lCatIdx).Addresses.Length - 1)
+                        lListOfCategories(lCatIdx).Addresses.Length - 1
 
                         'Retrieve the addresses on each category
                         If lListOfCategories(lCatIdx).Addresses(lAddIdx) Is Nothing = False Then

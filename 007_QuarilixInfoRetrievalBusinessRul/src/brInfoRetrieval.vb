@@ -178,6 +178,51 @@ Partial Public Class brInfoRetrieval
 
     End Function
 
+    ''' <summary>
+    ''' Returns every column of the product's LocalStore rows whose code column holds one of the
+    ''' request's codes, in a table named DetailData, or "" when no row has them. The product id and
+    ''' the codes are bound as parameters.
+    ''' </summary>
+    Private Function GetDetailData(Optional ByVal Schema As Boolean = False) As String
+        Dim DetailDataSet As DataSet
+        Dim CodeDataSet As DataSet
+        Dim CodeNodes As XmlNodeList
+        Dim strTable As String
+        Dim strSQL As String
+        Dim strCodeField As String
+        Dim X As Integer
+
+        mstrTypeOfProduct = GetNodeArray(moInfoRequest, "REQUESTTYPE")
+
+        strSQL = "SELECT * FROM Product WHERE Product.PID=@PID"
+        CodeDataSet = mdcInfoRetrieval.GetDataSet(strSQL, "ProductData", New String() {"@PID"}, New Object() {mstrTypeOfProduct(0)})
+        If CodeDataSet.Tables("ProductData").Rows.Count > 0 Then
+            strTable = CodeDataSet.Tables("ProductData").Rows(0).Item("LocalStore").ToString
+        End If
+
+        strCodeField = ConfigurationSettings.AppSettings.Get(mstrTypeOfProduct(0))
+        CodeNodes = moInfoRequest.DocumentElement.SelectNodes("ITEMS/ITEM/CODE")
+        Dim arrNames(CodeNodes.Count - 1) As String
+        Dim arrValues(CodeNodes.Count - 1) As Object
+        strSQL = "SELECT * FROM " & strTable & " WHERE "
+        For X = 0 To CodeNodes.Count - 1
+            arrNames(X) = "@Code" & X
+            arrValues(X) = CodeNodes(X).InnerText
+            strSQL = strSQL & strCodeField & "=" & arrNames(X) & " OR "
+        Next
+        ' This drops the trailing " OR ".
+        strSQL = Left(strSQL, Len(strSQL) - 4)
+
+        DetailDataSet = mdcInfoRetrieval.GetDataSet(strSQL, "DetailData", arrNames, arrValues)
+
+        If Schema Then
+            Return DetailDataSet.GetXmlSchema
+        ElseIf DetailDataSet.Tables("DetailData").Rows.Count = 0 Then
+            Return ""
+        End If
+        Return DetailDataSet.GetXml
+    End Function
+
     Private Function GetAttribute(ByRef AnswerElement As XmlElement, ByRef Name As String) As String
         Dim TheReturn As String
 

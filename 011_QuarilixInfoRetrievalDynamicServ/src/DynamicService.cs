@@ -15,6 +15,16 @@ public class DynamicService : HttpGetClientProtocol
     private object m_result;
     private ContentUtility.Types m_type;
     private object[] m_args;
+    private string m_url;
+
+    /// <summary>
+    /// Mono's Url turns the "[%]" tokens into "[%25]", so the URL is kept here as it was given.
+    /// </summary>
+    public new string Url
+    {
+        get { return m_url; }
+        set { m_url = value; base.Url = value; }
+    }
 
     public DynamicService(string URL)
     {

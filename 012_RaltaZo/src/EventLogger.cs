@@ -21,9 +21,9 @@ namespace RaltaZo
 			string Message = "" + 
 				"Application: " + e.Source + "\r\n" +
 				"Message: " + e.Message + "\r\n";
-			// TargetSite and StackTrace are read without null checks, so this expects an exception
-			// that was actually thrown.
-			if(e.TargetSite.Name.Length > 0)
+			// Under Mono the ThreadAbortException of Response.Redirect has no TargetSite. StackTrace
+			// is read without a null check, so this expects an exception that was actually thrown.
+			if(e.TargetSite != null && e.TargetSite.Name.Length > 0)
 				Message = Message +
 					"Thrown by: " + e.TargetSite.DeclaringType.Name + "." + e.TargetSite.Name + "\r\n";
 			if(e.StackTrace.Length > 0)

@@ -265,6 +265,10 @@ namespace RaltaZo {
 			}
 			catch (Exception e) {
 				EventLogger.LogException(e);
+				// Mono does not always raise the ThreadAbortException of Response.Redirect again at the
+				// end of this block, so it is raised here.
+				if (e is System.Threading.ThreadAbortException)
+					throw;
 				return null;
 			}
 		}

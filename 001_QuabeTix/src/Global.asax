@@ -1,0 +1,1 @@
+<%@ Application Inherits="QuabeTix.Global" Language="C#" %>

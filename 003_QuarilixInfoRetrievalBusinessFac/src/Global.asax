@@ -1,0 +1,1 @@
+<%@ Application Inherits="Quarilix.InfoRetrieval.BusinessFacade.Global" Language="C#" %>

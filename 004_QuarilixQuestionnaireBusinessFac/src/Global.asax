@@ -1,0 +1,1 @@
+<%@ Application Inherits="Quarilix.Questionnaire.BusinessFacade.Global" Language="C#" %>

@@ -1,0 +1,1 @@
+<%@ Application Inherits="Quarilix.ShopScraper.BusinessFacade.Global" Language="C#" %>

@@ -1,0 +1,1 @@
+<%@ Application Inherits="RaltaZo.Global" Language="C#" %>
