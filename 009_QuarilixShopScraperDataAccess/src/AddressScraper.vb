@@ -233,26 +233,30 @@ Public Class RequestState
             End Try
         End If
 
-        'Increment the counter and extract the addresses
-        Dim visitedCount As Integer = Interlocked.Increment(AddressScraper.GlobalVisitedCounter)
+        ' The callbacks of the three requests run at once, so one at a time counts, stores its hits
+        ' and, last, ends the wait.
+        SyncLock GetType(AddressScraper)
+            'Increment the counter and extract the addresses
+            Dim visitedCount As Integer = Interlocked.Increment(AddressScraper.GlobalVisitedCounter)
 
-        ' Slots follow finish order, not request order. A body of one character or less adds
-        ' no entry, so earlier slots can stay Nothing.
-        If Not RequestData Is Nothing And RequestData.Length > 1 Then
-            'resize the array to take in this result
-            ReDim Preserve AddressScraper.ShoppingHits(visitedCount - 1)
-            'extract the addresses from the scraped html
-            Dim r As Regex = New Regex(Me.regularExpression)
-            Dim matchCol As MatchCollection = r.Matches(RequestData.ToString)
-            'Add the hits to the array
-            AddressScraper.ShoppingHits(visitedCount - 1) = New AddressScraper.Hits(matchCol, shoppingCategory)
-        End If
+            ' Slots follow finish order, not request order. A body of one character or less adds
+            ' no entry, so earlier slots can stay Nothing.
+            If Not RequestData Is Nothing And RequestData.Length > 1 Then
+                'resize the array to take in this result
+                ReDim Preserve AddressScraper.ShoppingHits(visitedCount - 1)
+                'extract the addresses from the scraped html
+                Dim r As Regex = New Regex(Me.regularExpression)
+                Dim matchCol As MatchCollection = r.Matches(RequestData.ToString)
+                'Add the hits to the array
+                AddressScraper.ShoppingHits(visitedCount - 1) = New AddressScraper.Hits(matchCol, shoppingCategory)
+            End If
 
-        'if this is the last request to finish
-        If visitedCount = AddressScraper.NUMBEROFSITES Then
-            ' The wait ends only on the third Done call, so every request must reach Done
-            ' exactly once or ScrapeShoppingAddresses blocks forever.
-            AddressScraper.AllDone.Set()
-        End If
+            'if this is the last request to finish
+            If visitedCount = AddressScraper.NUMBEROFSITES Then
+                ' The wait ends only on the third Done call, so every request must reach Done
+                ' exactly once or ScrapeShoppingAddresses blocks forever.
+                AddressScraper.AllDone.Set()
+            End If
+        End SyncLock
     End Sub
 End Class

@@ -41,10 +41,7 @@ Namespace Global.System.Data.SqlClient
             End Set
         End Property
 
-        Public Property CommandText() As String
-            Get
-                Return Inner.CommandText
-            End Get
+        Public WriteOnly Property CommandText() As String
             Set(ByVal value As String)
                 Inner.CommandText = value
             End Set

@@ -20,15 +20,17 @@ public class RaltaZoTests
 	/// <summary>
 	/// Answers both pages of the questionnaire: the given seats answer id and fuel radio button on
 	/// the first, then a price from 15000 to 30000, an automatic gearbox and medium running costs.
+	/// Gives the two pages as they were shown.
 	/// </summary>
-	void Answer(string seats, string fuel)
+	string[] Answer(string seats, string fuel)
 	{
-		visitor.Get(Site + "questionnairepage.aspx?root=Car");
+		string first = visitor.Get(Site + "questionnairepage.aspx?root=Car");
 		visitor.Post(Site + "questionnairepage.aspx?root=Car", Next("JQF_1", seats, "JQF_2", fuel, "JQF_3", "Sam"));
 		Assert.Equal("/RaltaZo/questionnairepage.aspx?page=2&root=Car", visitor.Location);
-		visitor.Get(Site + "questionnairepage.aspx?page=2&root=Car");
+		string second = visitor.Get(Site + "questionnairepage.aspx?page=2&root=Car");
 		visitor.Post(Site + "questionnairepage.aspx?page=2&root=Car",
 			Next("JQF1_4", "15000", "JQF2_4", "30000", "JQF_5", "on", "JQF_6", "8"));
+		return new[] { first, second };
 	}
 
 	[Fact]
@@ -44,22 +46,16 @@ public class RaltaZoTests
 	[Fact]
 	public void TheQuestionnaireStoresEachPageAndLeadsToTheMatches()
 	{
-		string first = visitor.Get(Site + "questionnairepage.aspx?root=Car");
-		Assert.Contains("Your household", first);
-		Assert.Contains("<select name=\"Question$JQF_1\"", first);
-		Assert.Contains("type=\"radio\" name=\"Question$JQF_2\" value=\"JQF1_2\"", first);
-		Assert.Contains("maxlength=\"30\" name=\"Question$JQF_3\"", first);
-
-		visitor.Post(Site + "questionnairepage.aspx?root=Car", Next("JQF_1", "2", "JQF_2", "JQF1_2", "JQF_3", "Sam"));
-		Assert.Equal("/RaltaZo/questionnairepage.aspx?page=2&root=Car", visitor.Location);
-		string second = visitor.Get(Site + "questionnairepage.aspx?page=2&root=Car");
-		Assert.Contains("Your budget", second);
-		Assert.Contains("name=\"Question$JQF1_4\"", second);
-		Assert.Contains("name=\"Question$JQF2_4\"", second);
-		Assert.Contains("type=\"checkbox\" name=\"Question$JQF_5\"", second);
-		Assert.Contains("<option value=\"8\">Medium</option>", second);
-
-		visitor.Post(Site + "questionnairepage.aspx?page=2&root=Car", Next("JQF1_4", "15000", "JQF2_4", "30000", "JQF_6", "8"));
+		string[] pages = Answer("2", "JQF1_2");
+		Assert.Contains("Your household", pages[0]);
+		Assert.Contains("<select name=\"Question$JQF_1\"", pages[0]);
+		Assert.Contains("type=\"radio\" name=\"Question$JQF_2\" value=\"JQF1_2\"", pages[0]);
+		Assert.Contains("maxlength=\"30\" name=\"Question$JQF_3\"", pages[0]);
+		Assert.Contains("Your budget", pages[1]);
+		Assert.Contains("name=\"Question$JQF1_4\"", pages[1]);
+		Assert.Contains("name=\"Question$JQF2_4\"", pages[1]);
+		Assert.Contains("type=\"checkbox\" name=\"Question$JQF_5\"", pages[1]);
+		Assert.Contains("<option value=\"8\">Medium</option>", pages[1]);
 		Assert.Equal("/RaltaZo/matchingpage.aspx?root=Car", visitor.Location);
 	}
 
