@@ -82,6 +82,7 @@ namespace Quarilix.NeighborhoodScraper.DataAccess
 				// The page is read as ASCII, so any non-ASCII byte becomes "?" before parsing.
 				oReader = new StreamReader(oResponse.GetResponseStream(), Encoding.ASCII);
 				oResult.strPage = oReader.ReadToEnd();
+				oResponse.Close();
 			}
 
 			catch( WebException oWebEx )
