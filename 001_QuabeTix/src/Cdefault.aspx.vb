@@ -51,16 +51,16 @@ Public Class Cdefault
     ''' </summary>
     Private Sub ResetURL()
 
-        Hyperlink1.NavigateUrl = "Locations.aspx?Cat=Pizzeria&State=" & txtState.Text & "&City=" & txtCity.Text
+        Hyperlink1.NavigateUrl = "Locations.aspx?Cat=Pizzeria&State=" & Server.UrlEncode(txtState.Text) & "&City=" & Server.UrlEncode(txtCity.Text)
 
         ' The plus decodes to a space, so Locations receives the category "Hardware Stores", which
         ' is compared with the Category column.
-        HyperLink2.NavigateUrl = "Locations.aspx?Cat=Hardware+Stores&State=" & txtState.Text & "&City=" & txtCity.Text
+        HyperLink2.NavigateUrl = "Locations.aspx?Cat=Hardware+Stores&State=" & Server.UrlEncode(txtState.Text) & "&City=" & Server.UrlEncode(txtCity.Text)
 
-        HyperLink3.NavigateUrl = "Locations.aspx?Cat=Groceries&State=" & txtState.Text & "&City=" & txtCity.Text
+        HyperLink3.NavigateUrl = "Locations.aspx?Cat=Groceries&State=" & Server.UrlEncode(txtState.Text) & "&City=" & Server.UrlEncode(txtCity.Text)
 
         ' No Cat parameter here, because Neighbourhood filters only on State and City.
-        HyperLink4.NavigateUrl = "Neighbourhood.aspx?State=" & txtState.Text & "&City=" & txtCity.Text
+        HyperLink4.NavigateUrl = "Neighbourhood.aspx?State=" & Server.UrlEncode(txtState.Text) & "&City=" & Server.UrlEncode(txtCity.Text)
     End Sub
 
 End Class

@@ -65,6 +65,7 @@ Public Class Locations
             myDataAdapter.Fill(myDataset)
         Else
             txtInfo.Text = "The request could not be processed. Please ensure that the following parameters are included in the querystring: Cat, State and City"
+            myConn.Close()
             Exit Sub
         End If
 

@@ -58,6 +58,7 @@ Public Class Neighbourhood
             myDataAdapter.Fill(myDataset)
         Else
             lblMessage.Text = "The request could not be processed. Please ensure that the following parameters are included in the querystring: Cat, State and City"
+            myConn.Close()
             Exit Sub
         End If
 

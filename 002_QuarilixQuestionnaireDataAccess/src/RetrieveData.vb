@@ -39,7 +39,11 @@ Public Class RetrieveData
 
         objDataAdapter.SelectCommand = objCommand
         ' With DataSetName "Groups" this writes one Group element per row under a Groups root.
-        objDataAdapter.Fill(dsReturn, "Group")
+        Try
+            objDataAdapter.Fill(dsReturn, "Group")
+        Finally
+            objCon.Close()
+        End Try
 
         ' Set The DataSet Name To The Parent NodeName In The XML
         dsReturn.DataSetName = "Groups"
@@ -49,8 +53,6 @@ Public Class RetrieveData
         For Each col In dsReturn.Tables(0).Columns
             col.ColumnMapping = MappingType.Attribute
         Next
-
-        objCon.Close()
 
         Return dsReturn
 
@@ -92,7 +94,11 @@ Public Class RetrieveData
         objCommand.Parameters.AddWithValue("@UserId", If(UserId, ""))
 
         objDataAdapter.SelectCommand = objCommand
-        objDataAdapter.Fill(dsReturn, "UserAnswer")
+        Try
+            objDataAdapter.Fill(dsReturn, "UserAnswer")
+        Finally
+            objCon.Close()
+        End Try
 
         ' Set The DataSet Name To The Parent NodeName In The XML
         dsReturn.DataSetName = "UserAnswers"
@@ -100,8 +106,6 @@ Public Class RetrieveData
         For Each col In dsReturn.Tables(0).Columns
             col.ColumnMapping = MappingType.Attribute
         Next
-
-        objCon.Close()
 
         Return dsReturn
 
@@ -145,28 +149,32 @@ Public Class RetrieveData
         objDataAdapter.SelectCommand = objCommand
         ' The names Groups, Question and Answer are looked up again when the relations are
         ' built, so rename them together.
-        objDataAdapter.Fill(dsReturn, "Groups")
+        Try
+            objDataAdapter.Fill(dsReturn, "Groups")
 
-        strSQL = "SELECT * FROM Question "
-        strSQL &= "WHERE Question.GroupId = ?"
-        ' Rows keep the order they were filled in, so this sets the question order in the XML.
-        strSQL &= " ORDER BY Question.SequenceNr"
+            strSQL = "SELECT * FROM Question "
+            strSQL &= "WHERE Question.GroupId = ?"
+            ' Rows keep the order they were filled in, so this sets the question order in the XML.
+            strSQL &= " ORDER BY Question.SequenceNr"
 
-        objCommand.CommandText = strSQL
+            objCommand.CommandText = strSQL
 
-        objDataAdapter.SelectCommand = objCommand
-        objDataAdapter.Fill(dsReturn, "Question")
+            objDataAdapter.SelectCommand = objCommand
+            objDataAdapter.Fill(dsReturn, "Question")
 
-        ' One query fetches the options of all questions in the group. Nesting later splits
-        ' them per question and keeps the SequenceNr order within each question.
-        strSQL = "SELECT Answer.* FROM Question "
-        strSQL &= "INNER JOIN Answer ON Question.Id = Answer.QuestionId "
-        strSQL &= "WHERE Question.GroupId = ?"
-        strSQL &= " ORDER BY Answer.SequenceNr"
-        objCommand.CommandText = strSQL
+            ' One query fetches the options of all questions in the group. Nesting later splits
+            ' them per question and keeps the SequenceNr order within each question.
+            strSQL = "SELECT Answer.* FROM Question "
+            strSQL &= "INNER JOIN Answer ON Question.Id = Answer.QuestionId "
+            strSQL &= "WHERE Question.GroupId = ?"
+            strSQL &= " ORDER BY Answer.SequenceNr"
+            objCommand.CommandText = strSQL
 
-        objDataAdapter.SelectCommand = objCommand
-        objDataAdapter.Fill(dsReturn, "Answer")
+            objDataAdapter.SelectCommand = objCommand
+            objDataAdapter.Fill(dsReturn, "Answer")
+        Finally
+            objCon.Close()
+        End Try
 
         ' Set The DataSet Name To The Parent NodeName In The XML
         dsReturn.DataSetName = "Group"
@@ -188,8 +196,6 @@ Public Class RetrieveData
         objRelation2 = dsReturn.Relations.Add("QARelation", dsReturn.Tables("Question").Columns("Id"), dsReturn.Tables("Answer").Columns("QuestionId"))
         ' Nests each Answer element inside its Question element.
         objRelation2.Nested = True
-
-        objCon.Close()
 
         Return dsReturn
 
@@ -231,7 +237,11 @@ Public Class RetrieveData
         objCommand.Parameters.AddWithValue("@UserId", UserId)
 
         objDataAdapter.SelectCommand = objCommand
-        objDataAdapter.Fill(dsReturn, "UserAnswer")
+        Try
+            objDataAdapter.Fill(dsReturn, "UserAnswer")
+        Finally
+            objCon.Close()
+        End Try
 
         ' Set The DataSet Name To The Parent NodeName In The XML
         dsReturn.DataSetName = "UserAnswers"
@@ -239,8 +249,6 @@ Public Class RetrieveData
         For Each col In dsReturn.Tables(0).Columns
             col.ColumnMapping = MappingType.Attribute
         Next
-
-        objCon.Close()
 
         Return dsReturn
 
@@ -276,7 +284,11 @@ Public Class RetrieveData
         objCommand.Parameters.AddWithValue("@UserId", If(UserId, ""))
 
         objDataAdapter.SelectCommand = objCommand
-        objDataAdapter.Fill(dsReturn, "UserAnswer")
+        Try
+            objDataAdapter.Fill(dsReturn, "UserAnswer")
+        Finally
+            objCon.Close()
+        End Try
 
         ' Set The DataSet Name To The Parent NodeName In The XML
         dsReturn.DataSetName = "UserAnswers"
@@ -284,8 +296,6 @@ Public Class RetrieveData
         For Each col In dsReturn.Tables(0).Columns
             col.ColumnMapping = MappingType.Attribute
         Next
-
-        objCon.Close()
 
         Return dsReturn
 
@@ -324,13 +334,13 @@ Public Class RetrieveData
             objDataAdapter.SelectCommand = objCommand
             objDataAdapter.Fill(dsReturn, "Groups")
 
-            objCon.Close()
-
             Return dsReturn
 
         Catch
             ' Do nothing. Should be no child groups.
             Return Nothing
+        Finally
+            objCon.Close()
         End Try
 
 

@@ -21,34 +21,37 @@ Public Class StoreData
         oConnection = DbConnection.BuildDBConn()
 
         ' Insert every answer of the selected group
-        For Each AnswerElement In xmlDataDoc.ChildNodes.Item(0).ChildNodes
-            TagName = "INSERT INTO UserAnswer (UserId, QuestionId, AnswerId, Answer)"
-            TagName &= " VALUES(?, ?, ?, ?) "
+        Try
+            For Each AnswerElement In xmlDataDoc.DocumentElement.ChildNodes
+                TagName = "INSERT INTO UserAnswer (UserId, QuestionId, AnswerId, Answer)"
+                TagName &= " VALUES(?, ?, ?, ?) "
 
-            Dim UserIdValue As String = Me.GetAttribute(AnswerElement, "UserId")
-            Dim QuestionIdValue As String = Me.GetAttribute(AnswerElement, "QuestionId")
-            Dim AnswerIdValue As String = Me.GetAttribute(AnswerElement, "AnswerId")
-            Dim AnswerValue As String = Me.GetAttribute(AnswerElement, "Answer")
+                Dim UserIdValue As String = Me.GetAttribute(AnswerElement, "UserId")
+                Dim QuestionIdValue As String = Me.GetAttribute(AnswerElement, "QuestionId")
+                Dim AnswerIdValue As String = Me.GetAttribute(AnswerElement, "AnswerId")
+                Dim AnswerValue As String = Me.GetAttribute(AnswerElement, "Answer")
 
-            oCommand.Connection = oConnection
-            oCommand.CommandText = TagName
-            ' The command is reused for every element, and clearing keeps parameters from
-            ' piling up.
-            oCommand.Parameters.Clear()
-            oCommand.Parameters.AddWithValue("@UserId", UserIdValue)
-            ' Only QuestionId and AnswerId turn "null" into DBNull. UserId and Answer keep the
-            ' text "null".
-            oCommand.Parameters.AddWithValue("@QuestionId", If(QuestionIdValue = "null", CObj(DBNull.Value), QuestionIdValue))
-            oCommand.Parameters.AddWithValue("@AnswerId", If(AnswerIdValue = "null", CObj(DBNull.Value), AnswerIdValue))
-            oCommand.Parameters.AddWithValue("@Answer", AnswerValue)
+                oCommand.Connection = oConnection
+                oCommand.CommandText = TagName
+                ' The command is reused for every element, and clearing keeps parameters from
+                ' piling up.
+                oCommand.Parameters.Clear()
+                oCommand.Parameters.AddWithValue("@UserId", UserIdValue)
+                ' Only QuestionId and AnswerId turn "null" into DBNull. UserId and Answer keep the
+                ' text "null".
+                oCommand.Parameters.AddWithValue("@QuestionId", If(QuestionIdValue = "null", CObj(DBNull.Value), QuestionIdValue))
+                oCommand.Parameters.AddWithValue("@AnswerId", If(AnswerIdValue = "null", CObj(DBNull.Value), AnswerIdValue))
+                oCommand.Parameters.AddWithValue("@Answer", AnswerValue)
 
-            ' Any count other than 1 stops the loop with an exception.
-            If oCommand.ExecuteNonQuery() <> 1 Then
-                Throw New System.Exception("Problems occured inserting answers into the database.")
-            End If
-        Next
-        ' Close database connection
-        oConnection.Close()
+                ' Any count other than 1 stops the loop with an exception.
+                If oCommand.ExecuteNonQuery() <> 1 Then
+                    Throw New System.Exception("Problems occured inserting answers into the database.")
+                End If
+            Next
+        Finally
+            ' Close database connection
+            oConnection.Close()
+        End Try
     End Sub
 
     ''' <summary>

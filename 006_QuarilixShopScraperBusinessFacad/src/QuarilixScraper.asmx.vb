@@ -106,12 +106,12 @@ Public Class QuarilixScraper
                             lShoppingAddressesXML += "<address>"
                             With lListOfCategories(lCatIdx).Addresses(lAddIdx)
                                 lShoppingAddressesXML += _
-                                    "<name>" & .Name & "</name>" & _
-                                    "<street>" & .Street & "</street>" & _
-                                    "<zip>" & .Zip & "</zip>" & _
-                                    "<state>" & .State & "</state>" & _
-                                    "<city>" & .City & "</city>" & _
-                                    "<phone>" & .Phone & "</phone>"
+                                    "<name>" & System.Security.SecurityElement.Escape(.Name) & "</name>" & _
+                                    "<street>" & System.Security.SecurityElement.Escape(.Street) & "</street>" & _
+                                    "<zip>" & System.Security.SecurityElement.Escape(.Zip) & "</zip>" & _
+                                    "<state>" & System.Security.SecurityElement.Escape(.State) & "</state>" & _
+                                    "<city>" & System.Security.SecurityElement.Escape(.City) & "</city>" & _
+                                    "<phone>" & System.Security.SecurityElement.Escape(.Phone) & "</phone>"
                             End With
                             lShoppingAddressesXML += "</address>"
                         End If

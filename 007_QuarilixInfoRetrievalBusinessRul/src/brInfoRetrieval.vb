@@ -81,13 +81,14 @@ Partial Public Class brInfoRetrieval
         Dim X As Int16
         Dim Y As Int16
 
-        Y = Convert.ToInt16(Root.ChildNodes.Count)
+        Y = Convert.ToInt16(Root.SelectNodes("*").Count)
 
-        ' The array has one entry per child, in document order. Int16 limits the count to 32767.
+        ' The array has one entry per child element, in document order, so an XML declaration or a
+        ' comment takes none. Int16 limits the count to 32767.
         Dim arrNodeArray(Y - 1) As String
 
         For X = 0 To Y - 1
-            arrNodeArray(X) = Convert.ToString(Root.ChildNodes(X).SelectSingleNode(Node).InnerText)
+            arrNodeArray(X) = Convert.ToString(Root.SelectNodes("*")(X).SelectSingleNode(Node).InnerText)
         Next
         Return arrNodeArray
 
@@ -155,12 +156,12 @@ Partial Public Class brInfoRetrieval
         ' This removes the comma left after the last column.
         strSQL = Left(strSQL, Len(strSQL) - 1) & " FROM " & strTable
         strSQL = strSQL & " WHERE " & GetCodes()
-        strOrder = GetAttribute(CType(moInfoRequest.ChildNodes.Item(0), XmlElement), "OrderBy")
+        strOrder = GetAttribute(moInfoRequest.DocumentElement, "OrderBy")
         ' SortOrder is only read when OrderBy was accepted, so a direction never appears without
         ' columns.
         If strOrder <> "null" AndAlso IsSafeOrderBy(strOrder) Then
             strSQL = strSQL & " ORDER BY " & strOrder
-            strOrder = GetAttribute(CType(moInfoRequest.ChildNodes.Item(0), XmlElement), "SortOrder")
+            strOrder = GetAttribute(moInfoRequest.DocumentElement, "SortOrder")
             If strOrder <> "null" AndAlso IsSortDirection(strOrder) Then
                 strSQL = strSQL & " " & strOrder
             End If

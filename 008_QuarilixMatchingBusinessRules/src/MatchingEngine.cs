@@ -11,8 +11,8 @@ namespace Quarilix.Matching.BusinessRules
 	public class MatchingEngine
 	{
 		/// <summary>
-		/// Criteria collected from the request are kept here and never cleared after a match, so a
-		/// second call to GoMatch on the same instance also sends the earlier request's criteria.
+		/// Criteria collected from the request are kept here. GoMatch clears them first, so each call
+		/// sends only its own request's criteria.
 		/// </summary>
 		ArrayList criteriaList = new ArrayList();
 		public MatchingEngine()
@@ -50,6 +50,7 @@ namespace Quarilix.Matching.BusinessRules
 			// included, becomes a Criterion.
 			if (xmlNodeList.Count == 1)
 			{
+				criteriaList.Clear();
 				for (int i = 0; i < xmlNodeList.Item(0).ChildNodes.Count; i++)
 				{
 					Criterion aCriterion = new Criterion(xmlNodeList.Item(0).ChildNodes.Item(i));

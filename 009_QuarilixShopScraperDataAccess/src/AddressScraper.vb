@@ -74,7 +74,7 @@ Public Class AddressScraper
         Dim tempURI As String
 
         'Pizzerias
-        tempURI = externalURL & "?Cat=Pizzeria&State=" & pState & "&City=" & pCity
+        tempURI = externalURL & "?Cat=Pizzeria&State=" & Uri.EscapeDataString(pState) & "&City=" & Uri.EscapeDataString(pCity)
         ' A match must begin with the category label. Each .+ stops at a line break, so each
         ' row has to sit on one line.
         expression = "Pizzeria" & expBase
@@ -82,13 +82,13 @@ Public Class AddressScraper
         ReqStates(0) = New RequestState("Pizzerias", expression)
 
         'Groceries
-        tempURI = externalURL & "?Cat=Groceries&State=" & pState & "&City=" & pCity
+        tempURI = externalURL & "?Cat=Groceries&State=" & Uri.EscapeDataString(pState) & "&City=" & Uri.EscapeDataString(pCity)
         expression = "Groceries" & expBase
         WebReqs(1) = WebRequest.Create(tempURI)
         ReqStates(1) = New RequestState("Groceries", expression)
 
         'HardwareStores
-        tempURI = externalURL & "?Cat=Hardware+Stores&State=" & pState & "&City=" & pCity
+        tempURI = externalURL & "?Cat=Hardware+Stores&State=" & Uri.EscapeDataString(pState) & "&City=" & Uri.EscapeDataString(pCity)
         ' The page label has a real space, while the query string above encodes it as '+'.
         expression = "Hardware Stores" & expBase
         WebReqs(2) = WebRequest.Create(tempURI)
@@ -104,8 +104,9 @@ Public Class AddressScraper
         ' Call the BeginGetResponse to enable Async retrieval of the web pages
         AllDone = New ManualResetEvent(False)
         ' Done uses this counter to detect the last finisher, so it must be zero before any
-        ' request starts.
+        ' request starts. The hits of an earlier scrape are dropped, so only this one's are returned.
         GlobalVisitedCounter = 0
+        ShoppingHits = Nothing
         ' Start the process of retrieval of the web pages
         GetPages()
 

@@ -149,9 +149,10 @@ Public Class Group
 				End With
 			Else
 				' the answers schema is quite oversized
-				Dim SchemaFile As New StreamWriter(CurDir() & "\" & mcsStoreAnswerSchema)
-				' The empty user id is used only to get the schema; the data is discarded.
+				' The empty user id is used only to get the schema; the data is discarded. The file is
+				' made only once the schema is there.
 				Dim Schema As String = .UserAnswers("").GetXmlSchema()
+				Dim SchemaFile As New StreamWriter(CurDir() & "\" & mcsStoreAnswerSchema)
 				SchemaFile.WriteLine(Schema)
 				SchemaFile.Close()
 				Return Schema

@@ -88,6 +88,18 @@ Public Class Question
 					iType = QuestionType.Between
 				Case "6"
 					iType = QuestionType.Smaller
+				Case "7"
+					iType = QuestionType.DateType
+				Case "8"
+					iType = QuestionType.BiggerDate
+				Case "9"
+					iType = QuestionType.BetweenDate
+				Case "10"
+					iType = QuestionType.SmallDate
+				Case "11"
+					iType = QuestionType.MultipleBetween
+				Case "12"
+					iType = QuestionType.MultipleSelect
 				Case Else
 			End Select
 			Return iType

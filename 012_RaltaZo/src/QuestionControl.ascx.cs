@@ -476,7 +476,7 @@ namespace RaltaZo
 			CheckBoxControl = new CheckBox();
 			CheckBoxControl.ID = ID;
 			CheckBoxControl.CssClass = "TextOnlyControl";
-			if (DefaultValue == "true") CheckBoxControl.Checked = true;
+			if (DefaultValue == Answer.GetAttribute("Answer")) CheckBoxControl.Checked = true;
 			CheckBoxControl.Text = Answer.GetAttribute("Answer");
 
 			Container.Controls.Add(CheckBoxControl);

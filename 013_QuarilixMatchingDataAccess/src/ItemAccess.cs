@@ -65,22 +65,23 @@ using System.Data.OleDb;
 									sqlStr = sqlStr + "((ItemProperty.ITMPRO_VAL_VALUE=";  
 									break;
 								case Criterion.Relation.LessThan: 
-									sqlStr = sqlStr + "((ItemProperty.ITMPRO_VAL_VALUE<";  
+									sqlStr = sqlStr + "((Right((Space(12)+ItemProperty.ITMPRO_VAL_VALUE), 12)<";  
 									break;
 								case Criterion.Relation.GreaterThan: 
-									sqlStr = sqlStr + "((ItemProperty.ITMPRO_VAL_VALUE>";  
+									sqlStr = sqlStr + "((Right((Space(12)+ItemProperty.ITMPRO_VAL_VALUE), 12)>";  
 									break;
 								case Criterion.Relation.LessThanOrEqual: 
-									sqlStr = sqlStr + "((ItemProperty.ITMPRO_VAL_VALUE<=";  
+									sqlStr = sqlStr + "((Right((Space(12)+ItemProperty.ITMPRO_VAL_VALUE), 12)<=";  
 									break;
 								case Criterion.Relation.GreaterThanOrEqual: 
-									sqlStr = sqlStr + "((ItemProperty.ITMPRO_VAL_VALUE>=";  
+									sqlStr = sqlStr + "((Right((Space(12)+ItemProperty.ITMPRO_VAL_VALUE), 12)>=";  
 									break;
 								case Criterion.Relation.Between: 
-									// Both sides are right-aligned to 12 characters so that text
-									// comparison orders numbers of up to 12 characters
-									// numerically. For example, "9" is padded to "           9",
-									// which sorts below "          10".
+									// Here and in the four comparisons above, both sides are
+									// right-aligned to 12 characters so that text comparison
+									// orders numbers of up to 12 characters numerically. For
+									// example, "9" is padded to "           9", which sorts below
+									// "          10".
 									sqlStr = sqlStr + "(( " + @"Right((Space(12)+ItemProperty.ITMPRO_VAL_VALUE), 12) Between ";
 									isBetween = true;
 									break;
@@ -100,7 +101,7 @@ using System.Data.OleDb;
 								// order as the ? marks in this text: value(s) first, then the
 								// property name.
 								sqlStr = sqlStr + " ?) AND (Property.PRO_NAME = ?)) ";
-								parameterValues.Add(theCriterion.ParameterValue1);
+								parameterValues.Add(theCriterion.CriterionRelation == Criterion.Relation.Equal ? theCriterion.ParameterValue1 : theCriterion.ParameterValue1.PadLeft(12));
 								parameterValues.Add(theCriterion.ParameterName);
 							}
 

@@ -70,7 +70,7 @@ namespace Quarilix.NeighborhoodScraper.DataAccess
 			String xmlDocument = System.Configuration.ConfigurationSettings.AppSettings.Get("ExternalURL");
 
 			//assemble query string
-			oResult.strURL = xmlDocument + "?State=" + strState + "&City=" + strCity;
+			oResult.strURL = xmlDocument + "?State=" + Uri.EscapeDataString(strState) + "&City=" + Uri.EscapeDataString(strCity);
 			//strings for response handling
 			String htmlResponse;
 			StreamReader htmlReader;
@@ -109,6 +109,7 @@ namespace Quarilix.NeighborhoodScraper.DataAccess
 				}
 		
 				Console.Write(oWebEx.ToString());
+				if (oWebEx.Response != null) oWebEx.Response.Close();
 			}
 
 			return oResult;

@@ -42,6 +42,7 @@ public class InfoRetrievalTests
 		XmlNodeList columns = Xml(reply).SelectSingleNode("/NewDataSet/SelectionData").ChildNodes;
 		Assert.Equal(new[] { "ItemCode", "Name", "Price" }, new[] { columns[0].Name, columns[1].Name, columns[2].Name });
 		Assert.Equal(3, columns.Count);
+		Assert.Equal(new[] { "3", "2" }, Codes(facade.RetrieveInfo("<?xml version=\"1.0\"?>" + request), "SelectionData"));
 
 		XmlDocument schema = Xml(facade.RetrieveSchema(request));
 		Assert.NotNull(schema.SelectSingleNode("//*[local-name()='element'][@name='SelectionData']"));

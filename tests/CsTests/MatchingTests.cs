@@ -38,6 +38,8 @@ public class MatchingTests
 	{
 		Assert.Equal("3=100 4=100", Sorted(Match("<Price Operator='Greater' Value1='30000'/>")));
 		Assert.Equal("4=100", Match("<Seats Operator='Less' Value1='5'/>"));
+		Assert.Equal("1=100 2=100 3=100 4=100", Sorted(Match("<Price Operator='Greater' Value1='9000'/>")));
+		Assert.Equal("1=100 2=100 3=100 4=100", Sorted(Match("<Seats Operator='Less' Value1='10'/>")));
 	}
 
 	static string Sorted(string items)

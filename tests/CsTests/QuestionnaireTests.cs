@@ -59,7 +59,7 @@ public class QuestionnaireTests
 	{
 		string user = Guid.NewGuid().ToString();
 		Assert.Equal("2", facade.StoreAnswers("1", Answer(user, "1", "2", "5")));
-		Assert.Equal("", facade.StoreAnswers("2", Answer(user, "5", "6", "Yes")));
+		Assert.Equal("", facade.StoreAnswers("2", "<?xml version=\"1.0\"?>" + Answer(user, "5", "6", "Yes")));
 
 		XmlNodeList stored = Xml(facade.GetAnswers("Car", user)).SelectNodes("/UserAnswers/UserAnswer");
 		Assert.Equal(2, stored.Count);

@@ -57,6 +57,7 @@ public class RaltaZoTests
 		Assert.Contains("type=\"checkbox\" name=\"Question$JQF_5\"", pages[1]);
 		Assert.Contains("<option value=\"8\">Medium</option>", pages[1]);
 		Assert.Equal("/RaltaZo/matchingpage.aspx?root=Car", visitor.Location);
+		Assert.Contains("type=\"checkbox\" name=\"Question$JQF_5\" checked=\"checked\"", visitor.Get(Site + "questionnairepage.aspx?page=2&root=Car"));
 	}
 
 	[Fact]

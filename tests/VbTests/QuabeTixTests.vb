@@ -27,10 +27,10 @@ Public Class QuabeTixTests
             page = Text.Encoding.ASCII.GetString(client.UploadValues(Site & "Cdefault.aspx", form))
         End Using
 
-        Assert.Contains("href=""Locations.aspx?Cat=Pizzeria&amp;State=NY&amp;City=New York""", page)
-        Assert.Contains("href=""Locations.aspx?Cat=Hardware+Stores&amp;State=NY&amp;City=New York""", page)
-        Assert.Contains("href=""Locations.aspx?Cat=Groceries&amp;State=NY&amp;City=New York""", page)
-        Assert.Contains("href=""Neighbourhood.aspx?State=NY&amp;City=New York""", page)
+        Assert.Contains("href=""Locations.aspx?Cat=Pizzeria&amp;State=NY&amp;City=New+York""", page)
+        Assert.Contains("href=""Locations.aspx?Cat=Hardware+Stores&amp;State=NY&amp;City=New+York""", page)
+        Assert.Contains("href=""Locations.aspx?Cat=Groceries&amp;State=NY&amp;City=New+York""", page)
+        Assert.Contains("href=""Neighbourhood.aspx?State=NY&amp;City=New+York""", page)
         Assert.Contains(">Green Basket Market<", GetPage("Locations.aspx?Cat=Groceries&State=NY&City=New York"))
     End Sub
 

@@ -33,6 +33,13 @@ Public Class ShopScraperTests
         Assert.Equal("Nuts and Bolts|15 Canal St|10002|NY|New York|212-555-0192", String.Join("|",
             Shop("name").InnerText, Shop("street").InnerText, Shop("zip").InnerText, Shop("state").InnerText,
             Shop("city").InnerText, Shop("phone").InnerText))
+        Assert.NotNull(Addresses.SelectSingleNode("/ShoppingAddresses/Groceries/address[name='Bread & Butter']"))
+    End Sub
+
+    <Fact>
+    Public Sub AScrapeWhosePagesFailGivesNoAddressesOfTheOneBefore()
+        GetShoppingAddresses("NY", "New York")
+        Assert.Equal("Webservice is currently not available. Sorry for the inconvenience.", GetShoppingAddresses("NY", "&lt;b&gt;"))
     End Sub
 
     <Fact>

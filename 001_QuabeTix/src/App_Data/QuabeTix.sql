@@ -5,7 +5,7 @@ CREATE TABLE NeighbourhoodInfo (State TEXT, City TEXT, Population TEXT, NearestB
 INSERT INTO AddressDemo VALUES ('Pizzeria', 'Tony''s Slice', '120 Mulberry St', '10013', 'New York', 'NY', '212-555-0141');
 INSERT INTO AddressDemo VALUES ('Pizzeria', 'Brick Oven Co', '48 Bleecker St', '10012', 'New York', 'NY', '212-555-0177');
 INSERT INTO AddressDemo VALUES ('Groceries', 'Green Basket Market', '301 Amsterdam Ave', '10023', 'New York', 'NY', '212-555-0118');
-INSERT INTO AddressDemo VALUES ('Groceries', 'Corner Fresh', '77 Avenue A', '10009', 'New York', 'NY', '212-555-0163');
+INSERT INTO AddressDemo VALUES ('Groceries', 'Bread & Butter', '77 Avenue A', '10009', 'New York', 'NY', '212-555-0163');
 INSERT INTO AddressDemo VALUES ('Hardware Stores', 'Nuts and Bolts', '15 Canal St', '10002', 'New York', 'NY', '212-555-0192');
 INSERT INTO AddressDemo VALUES ('Pizzeria', 'Harbor Pizza', '900 Harbor Dr', '92101', 'San Diego', 'CA', '619-555-0125');
 INSERT INTO AddressDemo VALUES ('Groceries', 'Sunset Grocers', '2200 Adams Ave', '92116', 'San Diego', 'CA', '619-555-0150');
