@@ -80,15 +80,16 @@ Partial Public Class brInfoRetrieval
         On Error Resume Next
         Dim X As Int16
         Dim Y As Int16
+        Dim Children As XmlNodeList = Root.SelectNodes("*")
 
-        Y = Convert.ToInt16(Root.SelectNodes("*").Count)
+        Y = Convert.ToInt16(Children.Count)
 
         ' The array has one entry per child element, in document order, so an XML declaration or a
         ' comment takes none. Int16 limits the count to 32767.
         Dim arrNodeArray(Y - 1) As String
 
         For X = 0 To Y - 1
-            arrNodeArray(X) = Convert.ToString(Root.SelectNodes("*")(X).SelectSingleNode(Node).InnerText)
+            arrNodeArray(X) = Convert.ToString(Children(X).SelectSingleNode(Node).InnerText)
         Next
         Return arrNodeArray
 
