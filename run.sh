@@ -8,22 +8,22 @@ cd "$top"
 
 dotnet build Enterprise.sln -nologo -v q
 
-for script in */src/App_Data/*.sql; do
+for script in */App_Data/*.sql Quarilix/*/*/App_Data/*.sql; do
   rm -f "${script%.sql}.db"
   sqlite3 "${script%.sql}.db" < "$script"
 done
 
 declare -A paths=(
-  [QuabeTix]=001_QuabeTix
-  [QuarilixInfoRetrieval]=003_QuarilixInfoRetrievalBusinessFac
-  [QuarilixQuestionnaire]=004_QuarilixQuestionnaireBusinessFac
-  [QuarilixShopScraper]=006_QuarilixShopScraperBusinessFacad
-  [RaltaZo]=012_RaltaZo
-  [QuarilixMatching]=015_QuarilixMatchingBusinessFacade
+  [QuabeTix]=QuabeTix
+  [QuarilixInfoRetrieval]=Quarilix/InfoRetrieval/BusinessFacade
+  [QuarilixQuestionnaire]=Quarilix/Questionnaire/BusinessFacade
+  [QuarilixShopScraper]=Quarilix/ShopScraper/BusinessFacade
+  [RaltaZo]=RaltaZo
+  [QuarilixMatching]=Quarilix/Matching/BusinessFacade
 )
 apps=""
 for name in "${!paths[@]}"; do
-  [ -d "$top/${paths[$name]}/src" ] && apps="$apps,/$name:$top/${paths[$name]}/src"
+  [ -d "$top/${paths[$name]}" ] && apps="$apps,/$name:$top/${paths[$name]}"
 done
 
 rm -rf "$run"; mkdir -p "$run/eventlog" "$run/tmp"

@@ -1,10 +1,11 @@
-// Stand-in for the SQL Server providers that 005 (System.Data.SqlClient) and 013 (System.Data.OleDb)
-// call: SQL Server and its OLE DB provider can't be had here, so these classes run the same
-// statements on SQLite files through Mono.Data.Sqlite. Mono.Data.Sqlite's classes are sealed, so each
-// class here is a thin wrapper over one of them, with only the members that the callers use. It is
-// compiled from source into both parts, so its types are taken before those of System.Data.
-// The T-SQL that SQLite lacks is turned into SQLite's own: SELECT TOP n runs as LIMIT n, + between
-// strings as ||, and SPACE and RIGHT are registered as SQLite functions.
+// Stand-in for the SQL Server providers that the InfoRetrieval data access (System.Data.SqlClient)
+// and the Matching data access (System.Data.OleDb) call: SQL Server and its OLE DB provider can't
+// be had here, so these classes run the same statements on SQLite files through Mono.Data.Sqlite.
+// Mono.Data.Sqlite's classes are sealed, so each class here is a thin wrapper over one of them,
+// with only the members that the callers use. It is compiled from source into both parts, so its
+// types are taken before those of System.Data. The T-SQL that SQLite lacks is turned into SQLite's
+// own: SELECT TOP n runs as LIMIT n, + between strings as ||, and SPACE and RIGHT are registered as
+// SQLite functions.
 using System.Text.RegularExpressions;
 using Mono.Data.Sqlite;
 

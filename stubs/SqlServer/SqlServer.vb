@@ -1,8 +1,9 @@
-' Stand-in for the SQL Server providers that 001 (System.Data.SqlClient) and 002 (System.Data.OleDb)
-' call: SQL Server and its OLE DB provider can't be had here, so these classes run the same
-' statements on SQLite files through Mono.Data.Sqlite. Mono.Data.Sqlite's classes are sealed, so each
-' class here is a thin wrapper over one of them, with only the members that the callers use. It is
-' compiled from source into both parts, so its types are taken before those of System.Data.
+' Stand-in for the SQL Server providers that QuabeTix (System.Data.SqlClient) and the Questionnaire
+' data access (System.Data.OleDb) call: SQL Server and its OLE DB provider can't be had here, so
+' these classes run the same statements on SQLite files through Mono.Data.Sqlite. Mono.Data.Sqlite's
+' classes are sealed, so each class here is a thin wrapper over one of them, with only the members
+' that the callers use. It is compiled from source into both parts, so its types are taken before
+' those of System.Data.
 Imports Mono.Data.Sqlite
 
 Namespace Global.System.Data.SqlClient
