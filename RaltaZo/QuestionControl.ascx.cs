@@ -286,35 +286,35 @@ namespace RaltaZo
 				//Add min value check
 				if (Question.GetAttribute("MinValue") != "")
 				{
-					CompareValidator Validator1;
+					CompareValidator MinValidator;
 
-					Validator1 = new CompareValidator();
-					Validator1.Type = VType;
-					Validator1.ControlToValidate = ID;
-					Validator1.Display = ValidatorDisplay.Dynamic;
-					Validator1.ErrorMessage = "Field '" + Question.GetAttribute("Question") + "' must be > " + Question.GetAttribute("MinValue") + ".";
-					Validator1.Text = ErrorIndicator;
-					Validator1.ValueToCompare = Question.GetAttribute("MinValue");
-					Validator1.Operator = ValidationCompareOperator.GreaterThan;
+					MinValidator = new CompareValidator();
+					MinValidator.Type = VType;
+					MinValidator.ControlToValidate = ID;
+					MinValidator.Display = ValidatorDisplay.Dynamic;
+					MinValidator.ErrorMessage = "Field '" + Question.GetAttribute("Question") + "' must be > " + Question.GetAttribute("MinValue") + ".";
+					MinValidator.Text = ErrorIndicator;
+					MinValidator.ValueToCompare = Question.GetAttribute("MinValue");
+					MinValidator.Operator = ValidationCompareOperator.GreaterThan;
 
-					Container.Controls.Add(Validator1);	
+					Container.Controls.Add(MinValidator);	
 				}
 
 				//Add max value check
 				if (Question.GetAttribute("MaxValue") != "")
 				{
-					CompareValidator Validator1;
+					CompareValidator MaxValidator;
 
-					Validator1 = new CompareValidator();
-					Validator1.Type = VType;
-					Validator1.ControlToValidate = ID;
-					Validator1.Display = ValidatorDisplay.Dynamic;
-					Validator1.ErrorMessage = "Field '" + Question.GetAttribute("Question") + "' must be < " + Question.GetAttribute("MaxValue") + ".";
-					Validator1.Text = ErrorIndicator;
-					Validator1.ValueToCompare = Question.GetAttribute("MaxValue");
-					Validator1.Operator = ValidationCompareOperator.LessThan;
+					MaxValidator = new CompareValidator();
+					MaxValidator.Type = VType;
+					MaxValidator.ControlToValidate = ID;
+					MaxValidator.Display = ValidatorDisplay.Dynamic;
+					MaxValidator.ErrorMessage = "Field '" + Question.GetAttribute("Question") + "' must be < " + Question.GetAttribute("MaxValue") + ".";
+					MaxValidator.Text = ErrorIndicator;
+					MaxValidator.ValueToCompare = Question.GetAttribute("MaxValue");
+					MaxValidator.Operator = ValidationCompareOperator.LessThan;
 
-					Container.Controls.Add(Validator1);	
+					Container.Controls.Add(MaxValidator);	
 				}
 			}
 		}
@@ -507,17 +507,17 @@ namespace RaltaZo
 				Container.Controls.Add(RadioButtonControl);
 			}
 
-			System.Web.UI.WebControls.RadioButton RadioButtonControl1;
+			System.Web.UI.WebControls.RadioButton NoSelectionControl;
 
-			RadioButtonControl1 = new RadioButton();
-			RadioButtonControl1.Text = NoSelection;
-			RadioButtonControl1.ID = "JQFNOSEL" + "_" + ID.Remove(0,ID.IndexOf("_")+1);
-			RadioButtonControl1.CssClass = "TextOnlyControl";
+			NoSelectionControl = new RadioButton();
+			NoSelectionControl.Text = NoSelection;
+			NoSelectionControl.ID = "JQFNOSEL" + "_" + ID.Remove(0,ID.IndexOf("_")+1);
+			NoSelectionControl.CssClass = "TextOnlyControl";
 			// "No Selection" is preselected only when no stored answer exists.
-			if (DefaultValue.Length == 0) RadioButtonControl1.Checked = true;
-			RadioButtonControl1.GroupName = ID;
+			if (DefaultValue.Length == 0) NoSelectionControl.Checked = true;
+			NoSelectionControl.GroupName = ID;
 
-			Container.Controls.Add(RadioButtonControl1);
+			Container.Controls.Add(NoSelectionControl);
 		}
 
 		/// <summary>
@@ -782,31 +782,31 @@ namespace RaltaZo
 			newNode.Attributes.Append(attribute);
 			if (Answer.Length != 0)
 			{
-				XmlAttribute attribute1;
-				attribute1 = Document.CreateAttribute("Answer");
-				attribute1.Value = Answer;
-				newNode.Attributes.Append(attribute1);
+				XmlAttribute answerAttribute;
+				answerAttribute = Document.CreateAttribute("Answer");
+				answerAttribute.Value = Answer;
+				newNode.Attributes.Append(answerAttribute);
 			}
 			if (AnswerId.Length != 0)
 			{
-				XmlAttribute attribute3;
-				attribute3 = Document.CreateAttribute("AnswerId");
-				attribute3.Value = AnswerId;
-				newNode.Attributes.Append(attribute3);
+				XmlAttribute answerIdAttribute;
+				answerIdAttribute = Document.CreateAttribute("AnswerId");
+				answerIdAttribute.Value = AnswerId;
+				newNode.Attributes.Append(answerIdAttribute);
 			}
 			if ((MinAnswer.Length != 0) && (DocType == SessionDocType))
 			{
-				XmlAttribute attribute5;
-				attribute5 = Document.CreateAttribute("MinAnswer");
-				attribute5.Value = MinAnswer;
-				newNode.Attributes.Append(attribute5);
+				XmlAttribute minAnswerAttribute;
+				minAnswerAttribute = Document.CreateAttribute("MinAnswer");
+				minAnswerAttribute.Value = MinAnswer;
+				newNode.Attributes.Append(minAnswerAttribute);
 			}
 			if ((MaxAnswer.Length != 0) && (DocType == SessionDocType))
 			{
-				XmlAttribute attribute6;
-				attribute6 = Document.CreateAttribute("MaxAnswer");
-				attribute6.Value = MaxAnswer;
-				newNode.Attributes.Append(attribute6);
+				XmlAttribute maxAnswerAttribute;
+				maxAnswerAttribute = Document.CreateAttribute("MaxAnswer");
+				maxAnswerAttribute.Value = MaxAnswer;
+				newNode.Attributes.Append(maxAnswerAttribute);
 			}
 
 			answersNode.AppendChild(newNode);

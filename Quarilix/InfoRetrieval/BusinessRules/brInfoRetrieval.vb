@@ -98,14 +98,14 @@ Partial Public Class brInfoRetrieval
 
     Private Function GetCodes() As String
         Dim ReturnCodes As String
-        Dim AnswersNode As XmlNode
+        Dim ItemsNode As XmlNode
         Dim ItemNode As XmlNode
         Dim X As Int16
         Dim Y As Int16
 
 
-        AnswersNode = CType(moInfoRequest.DocumentElement, XmlNode).SelectSingleNode("ITEMS")
-        Y = Convert.ToInt16(AnswersNode.ChildNodes.Count)
+        ItemsNode = CType(moInfoRequest.DocumentElement, XmlNode).SelectSingleNode("ITEMS")
+        Y = Convert.ToInt16(ItemsNode.ChildNodes.Count)
 
 
         Dim strCodeField As String
@@ -113,7 +113,7 @@ Partial Public Class brInfoRetrieval
         strCodeField = ConfigurationSettings.AppSettings.Get(mstrTypeOfProduct(0))
         ReturnCodes = ""
         For X = 1 To Y
-            ItemNode = AnswersNode.ChildNodes.Item(X - 1)
+            ItemNode = ItemsNode.ChildNodes.Item(X - 1)
             ReturnCodes = ReturnCodes & " " & strCodeField & "='" & SqlText(Convert.ToString(ItemNode.SelectSingleNode("CODE").InnerText)) & "' OR "
         Next
         ' This drops the trailing " OR ". For codes A and B with field ID, " ID='A' OR  ID='B' OR
@@ -225,15 +225,15 @@ Partial Public Class brInfoRetrieval
         Return DetailDataSet.GetXml
     End Function
 
-    Private Function GetAttribute(ByRef AnswerElement As XmlElement, ByRef Name As String) As String
-        Dim TheReturn As String
+    Private Function GetAttribute(ByRef RequestElement As XmlElement, ByRef Name As String) As String
+        Dim strAttribute As String
 
-        TheReturn = AnswerElement.GetAttribute(Name)
+        strAttribute = RequestElement.GetAttribute(Name)
 
         ' Missing and empty attributes both map to "null". An attribute whose value is literally
         ' "null" is therefore treated as absent.
-        If TheReturn <> "" Then
-            Return TheReturn
+        If strAttribute <> "" Then
+            Return strAttribute
         End If
         Return "null"
     End Function

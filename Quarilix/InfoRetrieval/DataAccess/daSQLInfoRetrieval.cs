@@ -41,7 +41,7 @@ namespace Quarilix.InfoRetrieval.DataAccess
 		}
 
 
-		public System.Data.DataSet GetDataSet( string SQLCommand,string DataSetName)
+		public System.Data.DataSet GetDataSet( string SQLCommand,string TableName)
 		{
 			//created to ADO data adpater
 			System.Data.SqlClient.SqlDataAdapter daSQLAdapter = new System.Data.SqlClient.SqlDataAdapter();
@@ -51,9 +51,8 @@ namespace Quarilix.InfoRetrieval.DataAccess
 			oCommand.CommandText=SQLCommand;
 
 			daSQLAdapter.SelectCommand=oCommand;
-			// DataSetName becomes the name of the table that Fill creates inside the returned set.
 			// The connection is already open, so Fill leaves it open afterwards.
-			daSQLAdapter.Fill(dsDataSet,DataSetName);
+			daSQLAdapter.Fill(dsDataSet,TableName);
 
 			return dsDataSet;
 		}
@@ -62,13 +61,13 @@ namespace Quarilix.InfoRetrieval.DataAccess
 		/// GetDataSet with parameters: ParameterValues[i] is bound to the SQL's ParameterNames[i]. The
 		/// parameters are cleared again afterwards, since the command is shared by every call.
 		/// </summary>
-		public System.Data.DataSet GetDataSet(string SQLCommand, string DataSetName, string[] ParameterNames, object[] ParameterValues)
+		public System.Data.DataSet GetDataSet(string SQLCommand, string TableName, string[] ParameterNames, object[] ParameterValues)
 		{
 			for (int i = 0; i < ParameterNames.Length; i++)
 				oCommand.Parameters.AddWithValue(ParameterNames[i], ParameterValues[i]);
 			try
 			{
-				return GetDataSet(SQLCommand, DataSetName);
+				return GetDataSet(SQLCommand, TableName);
 			}
 			finally
 			{

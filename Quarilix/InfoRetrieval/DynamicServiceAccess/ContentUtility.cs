@@ -16,13 +16,13 @@ public class ContentUtility
 
     private struct conversion
     {
-        public Types x;
-        public string y;
+        public Types type;
+        public string name;
 
-        public conversion(Types type, string str)
+        public conversion(Types type, string name)
         {
-            x = type;
-            y = str;
+            this.type = type;
+            this.name = name;
         }
     }
 
@@ -59,7 +59,7 @@ public class ContentUtility
     {
         // Linear search with exact, case-sensitive match; an unknown name returns undefined.
         foreach(conversion c in cm_table)
-            if(c.y == Descr) return c.x;
+            if(c.name == Descr) return c.type;
         
         return Types.undefined;
     }
@@ -72,7 +72,7 @@ public class ContentUtility
     public static string FromEnum(Types type)
     {
         foreach(conversion c in cm_table)
-            if(c.x == type) return c.y;
+            if(c.type == type) return c.name;
         
         // Types.undefined has no table entry and maps here.
         return "";

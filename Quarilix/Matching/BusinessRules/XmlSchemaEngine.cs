@@ -5,11 +5,11 @@ namespace Quarilix.Matching.BusinessRules
 {
 	public class XmlSchemaEngine
 	{
-		private SchemaGenerator aSchemaEngine;
+		private SchemaGenerator aSchemaGenerator;
 
 		public XmlSchemaEngine()
 		{
-			aSchemaEngine = new SchemaGenerator();
+			aSchemaGenerator = new SchemaGenerator();
 		}
 
 		// Retrieves the available properties as an Xml schema or a compact Xml document 
@@ -17,7 +17,7 @@ namespace Quarilix.Matching.BusinessRules
 		{
 			// Both strings are passed by reference and filled in by SchemaGenerator; the values
 			// passed in may be replaced.
-			aSchemaEngine.GetPropertyXmlSchema(ref propertySchema, ref propertyRange);
+			aSchemaGenerator.GetPropertyXmlSchema(ref propertySchema, ref propertyRange);
 		}
 
 	}

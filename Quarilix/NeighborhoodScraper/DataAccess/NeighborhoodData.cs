@@ -67,10 +67,10 @@ namespace Quarilix.NeighborhoodScraper.DataAccess
 			StreamReader oReader;
 			Result oResult = new Result();
 
-			String xmlDocument = System.Configuration.ConfigurationSettings.AppSettings.Get("ExternalURL");
+			String strExternalURL = System.Configuration.ConfigurationSettings.AppSettings.Get("ExternalURL");
 
 			//assemble query string
-			oResult.strURL = xmlDocument + "?State=" + Uri.EscapeDataString(strState) + "&City=" + Uri.EscapeDataString(strCity);
+			oResult.strURL = strExternalURL + "?State=" + Uri.EscapeDataString(strState) + "&City=" + Uri.EscapeDataString(strCity);
 			//strings for response handling
 			String htmlResponse;
 			StreamReader htmlReader;

@@ -274,7 +274,7 @@ Public Class Group
 	''' <summary>
 	''' Zero-based. Only filled after GetEnumerator has run; before that the list is Nothing.
 	''' </summary>
-	Default Public ReadOnly Property [This](ByVal index As Integer) As Object
+	Default Public ReadOnly Property Item(ByVal index As Integer) As Object
 		Get
 			Return moQuestionsArray.Item(index)
 		End Get

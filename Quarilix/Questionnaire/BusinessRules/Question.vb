@@ -152,22 +152,19 @@ Public Class Question
 			moAnswersArray.Add(New Answer(iAnswerIndex, moAnswersRows))
 		Next
 
-		Return New QuestionEnumerator(Me)
+		Return New AnswerEnumerator(Me)
 	End Function
 
 	''' <summary>
 	''' Zero-based. Nothing before GetEnumerator has run.
 	''' </summary>
-	Default Public ReadOnly Property [This](ByVal index As Integer) As Object
+	Default Public ReadOnly Property Item(ByVal index As Integer) As Object
 		Get
 			Return moAnswersArray.Item(index)
 		End Get
 	End Property
 
-	''' <summary>
-	''' Walks the answers of one question, not questions.
-	''' </summary>
-	Class QuestionEnumerator
+	Class AnswerEnumerator
 		Inherits System.ComponentModel.Component
 		Implements System.Collections.IEnumerator
 

@@ -8,7 +8,7 @@ Public Class StoreData
     Public Sub GroupAnswers(ByVal AnswersXML As String)
         ' P&P-Best Practices Documentation
         ' http://www.gotdotnet.com/team/library/Default.aspx?objectid=653DFC99-9E79-45B7-8504-428D25D9CE8B
-        Dim TagName As String
+        Dim strSQL As String
 
         Dim AnswerElement As Xml.XmlElement
         Dim xmlDataDoc As System.Xml.XmlDataDocument = New Xml.XmlDataDocument
@@ -23,8 +23,8 @@ Public Class StoreData
         ' Insert every answer of the selected group
         Try
             For Each AnswerElement In xmlDataDoc.DocumentElement.ChildNodes
-                TagName = "INSERT INTO UserAnswer (UserId, QuestionId, AnswerId, Answer)"
-                TagName &= " VALUES(?, ?, ?, ?) "
+                strSQL = "INSERT INTO UserAnswer (UserId, QuestionId, AnswerId, Answer)"
+                strSQL &= " VALUES(?, ?, ?, ?) "
 
                 Dim UserIdValue As String = Me.GetAttribute(AnswerElement, "UserId")
                 Dim QuestionIdValue As String = Me.GetAttribute(AnswerElement, "QuestionId")
@@ -32,7 +32,7 @@ Public Class StoreData
                 Dim AnswerValue As String = Me.GetAttribute(AnswerElement, "Answer")
 
                 oCommand.Connection = oConnection
-                oCommand.CommandText = TagName
+                oCommand.CommandText = strSQL
                 ' The command is reused for every element, and clearing keeps parameters from
                 ' piling up.
                 oCommand.Parameters.Clear()

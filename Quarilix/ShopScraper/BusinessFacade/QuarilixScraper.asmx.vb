@@ -76,11 +76,11 @@ Public Class QuarilixScraper
 
         Try
             'Create and initialize our scraper with state and city passed.
-            Dim lAddressScarper As _
+            Dim lAddressScraper As _
                 New DataAccess.AddressScraper(pState, pCity)
             Dim lListOfCategories() As _
                 DataAccess.AddressScraper. _
-                Hits = lAddressScarper.ScrapeShoppingAddresses()
+                Hits = lAddressScraper.ScrapeShoppingAddresses()
 
             lShoppingAddressesXML = "<ShoppingAddresses>"
 
