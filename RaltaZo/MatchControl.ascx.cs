@@ -214,8 +214,7 @@ namespace RaltaZo {
 				MatchService _matcher = new MatchService();
 				string _matchingresult = _matcher.GetMatchingItems(_matchingdoc.OuterXml);
 				if (_matchingresult == null)	{
-					Exception ex = new Exception("Error in matching service");
-					throw(ex);
+					throw new Exception("Error in matching service");
 				}
 				if (_matchingresult.Length == 0)	{
 					Response.Redirect("questionnairepage.aspx?retry=2&root=" + Request.Params.GetValues("root")[0]);
@@ -231,8 +230,7 @@ namespace RaltaZo {
 				InfoRetrievalFacade _rfacade = new InfoRetrievalFacade();
 				string _inforesult = _rfacade.RetrieveInfo(_infodoc.OuterXml);
 				if (_inforesult == null) {
-					Exception ex = new Exception("Error in info retrieval service");
-					throw(ex);
+					throw new Exception("Error in info retrieval service");
 				}
 
 				// The schema is cached per product type for 12 hours with no file dependency.
@@ -241,8 +239,7 @@ namespace RaltaZo {
 				if (_schema == null) {
 					_schema = _rfacade.RetrieveSchema(_infodoc.OuterXml);
 					if (_schema == null) {
-						Exception ex = new Exception("Error in info retrieval service");
-						throw(ex);
+						throw new Exception("Error in info retrieval service");
 					}
 					Cache.Add("Schema_" + _pdef.GetAttribute("ProductType"),_schema,null,DateTime.Now.AddHours(12),Cache.NoSlidingExpiration,CacheItemPriority.BelowNormal,null);
 				}
@@ -286,8 +283,7 @@ namespace RaltaZo {
 			}
 			else {
 				EventLogger.LogError("Matching result cannot be shown.");
-				Exception ex = new Exception("Matching result cannot be shown.");
-				throw(ex);
+				throw new Exception("Matching result cannot be shown.");
 			}
 		}
 
@@ -302,8 +298,7 @@ namespace RaltaZo {
 				FillResultSet();
 			else {
 				EventLogger.LogError("Root is missing in querystring.");
-				Exception ex = new Exception("Root is missing in querystring.");
-				throw(ex);
+				throw new Exception("Root is missing in querystring.");
 			}
 		}
 		#endregion

@@ -217,8 +217,7 @@ namespace RaltaZo {
 					}
 					break;
 					default:
-					Exception ex = new Exception("Wrong section type in productControl");
-					throw(ex);
+					throw new Exception("Wrong section type in productControl");
 				}	
 			}
 			return true;
@@ -251,8 +250,7 @@ namespace RaltaZo {
 					InfoRetrievalFacade _rfacade = new InfoRetrievalFacade();
 					string _inforesult = _rfacade.RetrieveInfo(_infodoc.OuterXml);
 					if (_inforesult == null) {
-						Exception ex = new Exception("Error in info retrieval service");
-						throw(ex);
+						throw new Exception("Error in info retrieval service");
 					}
 					_proddoc = new XmlDocument();
 					_proddoc.LoadXml(_inforesult);

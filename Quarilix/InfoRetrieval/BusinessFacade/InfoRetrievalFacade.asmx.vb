@@ -48,9 +48,8 @@ Public Class InfoRetrievalFacade
         Try
             ' A new rules object is made on every call, none shared between requests.
             Dim objInfoRetrieval As New brInfoRetrieval
-            Return objInfoRetrieval.RetrieveInfo(Convert.ToString(InfoRequestXML))
+            Return objInfoRetrieval.RetrieveInfo(InfoRequestXML)
         Catch ex As Exception
-            Dim oEventLog As New System.Diagnostics.EventLog
             ' If the event source is not registered, writing tries to create it; lacking the
             ' rights, that throws and hides the original error.
             System.Diagnostics.EventLog.WriteEntry("InfoRetrievalFacade", ex.Message + vbCrLf + "Stacktrace: " + ex.StackTrace)
@@ -66,9 +65,8 @@ Public Class InfoRetrievalFacade
     <WebMethod()> Public Function RetrieveSchema(ByVal InfoRequestXML As String) As String
         Try
             Dim objInfoRetrieval As New brInfoRetrieval
-            Return objInfoRetrieval.RetrieveSchema(Convert.ToString(InfoRequestXML))
+            Return objInfoRetrieval.RetrieveSchema(InfoRequestXML)
         Catch ex As Exception
-            Dim oEventLog As New System.Diagnostics.EventLog
             System.Diagnostics.EventLog.WriteEntry("InfoRetrievalFacade", ex.Message + vbCrLf + "Stacktrace: " + ex.StackTrace)
             Err.Raise(Err.Number, ex.Source, ex.Message & vbCrLf & "Stacktrace: " & ex.StackTrace)
             Exit Function

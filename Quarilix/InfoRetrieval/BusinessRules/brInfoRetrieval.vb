@@ -68,10 +68,10 @@ Partial Public Class brInfoRetrieval
     Private Function GetInfoRequestType() As String
         Dim RootNode As XmlNode
 
-        RootNode = CType(moInfoRequest.DocumentElement, XmlNode)
+        RootNode = moInfoRequest.DocumentElement
 
         ' The root must have a TYPE child, or reading InnerText on the missing node throws.
-        Return Convert.ToString(RootNode.SelectSingleNode("TYPE").InnerText)
+        Return RootNode.SelectSingleNode("TYPE").InnerText
     End Function
 
     Private Function GetNodeArray(ByVal Root As XmlNode, ByVal Node As String) As String()
@@ -89,7 +89,7 @@ Partial Public Class brInfoRetrieval
         Dim arrNodeArray(Y - 1) As String
 
         For X = 0 To Y - 1
-            arrNodeArray(X) = Convert.ToString(Children(X).SelectSingleNode(Node).InnerText)
+            arrNodeArray(X) = Children(X).SelectSingleNode(Node).InnerText
         Next
         Return arrNodeArray
 
@@ -104,7 +104,7 @@ Partial Public Class brInfoRetrieval
         Dim Y As Int16
 
 
-        ItemsNode = CType(moInfoRequest.DocumentElement, XmlNode).SelectSingleNode("ITEMS")
+        ItemsNode = moInfoRequest.DocumentElement.SelectSingleNode("ITEMS")
         Y = Convert.ToInt16(ItemsNode.ChildNodes.Count)
 
 
@@ -114,7 +114,7 @@ Partial Public Class brInfoRetrieval
         ReturnCodes = ""
         For X = 1 To Y
             ItemNode = ItemsNode.ChildNodes.Item(X - 1)
-            ReturnCodes = ReturnCodes & " " & strCodeField & "='" & SqlText(Convert.ToString(ItemNode.SelectSingleNode("CODE").InnerText)) & "' OR "
+            ReturnCodes = ReturnCodes & " " & strCodeField & "='" & SqlText(ItemNode.SelectSingleNode("CODE").InnerText) & "' OR "
         Next
         ' This drops the trailing " OR ". For codes A and B with field ID, " ID='A' OR  ID='B' OR
         ' " becomes " ID='A' OR  ID='B'". With no ITEMS children the length is negative and Left
@@ -124,13 +124,12 @@ Partial Public Class brInfoRetrieval
     End Function
 
     Private Function GetSelectionData(Optional ByVal Schema As Boolean = False) As String
-        Dim SelectionDataSet As DataSet = New DataSet()
-        Dim CodeDataSet As DataSet = New DataSet()
-        Dim ValuesDS As DataSet = New DataSet()
+        Dim SelectionDataSet As DataSet
+        Dim CodeDataSet As DataSet
+        Dim ValuesDS As DataSet
         Dim drValues As DataRow
         Dim strTable As String
         Dim strSQL As String
-        Dim strCodeField As String
         Dim strOrder As String
         Dim strReturnXML As String
 

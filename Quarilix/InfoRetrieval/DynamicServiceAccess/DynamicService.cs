@@ -150,8 +150,7 @@ public class DynamicService : HttpGetClientProtocol
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
         // Invoke reads the XML reply according to the HttpMethod attribute; the unboxing cast
         // requires the reply to be exactly this type.
-        bool result = (bool)Invoke("GetBoolResult", URL, new Object[0]);
-        return result;
+        return (bool)Invoke("GetBoolResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -162,8 +161,7 @@ public class DynamicService : HttpGetClientProtocol
     public byte GetByteResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        byte result = (byte)Invoke("GetByteResult", URL, new Object[0]);
-        return result;
+        return (byte)Invoke("GetByteResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -174,8 +172,7 @@ public class DynamicService : HttpGetClientProtocol
     public char GetCharResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        char result = (char)Invoke("GetCharResult", URL, new Object[0]);
-        return result;
+        return (char)Invoke("GetCharResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -186,8 +183,7 @@ public class DynamicService : HttpGetClientProtocol
     public decimal GetDecimalResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        decimal result = (decimal)Invoke("GetDecimalResult", URL, new Object[0]);
-        return result;
+        return (decimal)Invoke("GetDecimalResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -198,8 +194,7 @@ public class DynamicService : HttpGetClientProtocol
     public double GetDoubleResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        double result = (double)Invoke("GetDoubleResult", URL, new Object[0]);
-        return result;
+        return (double)Invoke("GetDoubleResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -210,8 +205,7 @@ public class DynamicService : HttpGetClientProtocol
     public float GetFloatResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        float result = (float)Invoke("GetFloatResult", URL, new Object[0]);
-        return result;
+        return (float)Invoke("GetFloatResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -222,8 +216,7 @@ public class DynamicService : HttpGetClientProtocol
     public int GetIntResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        int result = (int)Invoke("GetIntResult", URL, new Object[0]);
-        return result;
+        return (int)Invoke("GetIntResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -234,8 +227,7 @@ public class DynamicService : HttpGetClientProtocol
     public long GetLongResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        long result = (long)Invoke("GetLongResult", URL, new Object[0]);
-        return result;
+        return (long)Invoke("GetLongResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -246,8 +238,7 @@ public class DynamicService : HttpGetClientProtocol
     public sbyte GetSByteResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        sbyte result = (sbyte)Invoke("GetSByteResult", URL, new Object[0]);
-        return result;
+        return (sbyte)Invoke("GetSByteResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -258,8 +249,7 @@ public class DynamicService : HttpGetClientProtocol
     public short GetShortResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        short result = (short)Invoke("GetShortResult", URL, new Object[0]);
-        return result;
+        return (short)Invoke("GetShortResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -270,8 +260,7 @@ public class DynamicService : HttpGetClientProtocol
     public uint GetUIntResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        uint result = (uint)Invoke("GetUIntResult", URL, new Object[0]);
-        return result;
+        return (uint)Invoke("GetUIntResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -282,8 +271,7 @@ public class DynamicService : HttpGetClientProtocol
     public ulong GetULongResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        ulong result = (ulong)Invoke("GetULongResult", URL, new Object[0]);
-        return result;
+        return (ulong)Invoke("GetULongResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -294,8 +282,7 @@ public class DynamicService : HttpGetClientProtocol
     public ushort GetUShortResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        ushort result = (ushort)Invoke("GetUShortResult", URL, new Object[0]);
-        return result;
+        return (ushort)Invoke("GetUShortResult", URL, new Object[0]);
     }
 
     /// <summary>
@@ -306,8 +293,7 @@ public class DynamicService : HttpGetClientProtocol
     public string GetStringResult()
     {
         string URL = ContentUtility.ReplaceTokens(Url, m_args);
-        string result = (string)Invoke("GetStringResult", URL, new Object[0]);
-        return result;
+        return (string)Invoke("GetStringResult", URL, new Object[0]);
     }
 
     /// <summary>

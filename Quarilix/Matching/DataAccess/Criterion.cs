@@ -29,8 +29,8 @@ namespace Quarilix.Matching.DataAccess
 			// Operator and Value1 are required. GetNamedItem returns null for a missing attribute,
 			// so reading Value then throws NullReferenceException. The element name itself becomes
 			// the property name.
-			string theOperator = matchCriterion.Attributes.GetNamedItem("Operator").Value.ToString();
-			parameterValue1 = matchCriterion.Attributes.GetNamedItem("Value1").Value.ToString();
+			string theOperator = matchCriterion.Attributes.GetNamedItem("Operator").Value;
+			parameterValue1 = matchCriterion.Attributes.GetNamedItem("Value1").Value;
 			switch (theOperator.ToLower())
 			{
 				case "equal":
@@ -51,7 +51,7 @@ namespace Quarilix.Matching.DataAccess
 				case "between":
 					criterionRelation = Relation.Between;
 					// Value2 is read only for between. For every other relation it stays null.
-					parameterValue2 = matchCriterion.Attributes.GetNamedItem("Value2").Value.ToString();
+					parameterValue2 = matchCriterion.Attributes.GetNamedItem("Value2").Value;
 					break;
 			}
 		}

@@ -25,9 +25,7 @@ namespace Quarilix.NeighborhoodScraper.DataAccess
 	
 		public XmlDocument GetNeighborhoodInfo(string strState, string strCity)
 		{
-			Result oResult = new Result();
-
-			oResult = GetHTML(strState, strCity);
+			Result oResult = GetHTML(strState, strCity);
 			XmlDocument oDocument = new XmlDocument();
 			XmlElement oRootNode = oDocument.CreateElement("NeighborhoodInfo");
 			oDocument.AppendChild(oRootNode);

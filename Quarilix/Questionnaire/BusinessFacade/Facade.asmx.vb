@@ -47,7 +47,6 @@ Public Class Facade
         Try
             Return group.GetRoot().Id
         Catch ex As Exception
-            Dim eventLog As System.Diagnostics.EventLog = New System.Diagnostics.EventLog()
             System.Diagnostics.EventLog.WriteEntry(csSourceObject, ex.Message + vbCrLf + csStackTrace + ex.StackTrace)
             Throw ex
         End Try
@@ -60,7 +59,6 @@ Public Class Facade
         Try
             Return group.GroupData()
         Catch ex As Exception
-            Dim eventLog As System.Diagnostics.EventLog = New System.Diagnostics.EventLog()
             System.Diagnostics.EventLog.WriteEntry(csSourceObject, ex.Message + vbCrLf + csStackTrace + ex.StackTrace)
             Throw ex
         End Try
@@ -73,7 +71,6 @@ Public Class Facade
         Try
             Return group.GroupSchema()
         Catch ex As Exception
-            Dim eventLog As System.Diagnostics.EventLog = New System.Diagnostics.EventLog()
             System.Diagnostics.EventLog.WriteEntry(csSourceObject, ex.Message + vbCrLf + csStackTrace + ex.StackTrace)
             Throw ex
         End Try
@@ -86,7 +83,6 @@ Public Class Facade
         Try
             Return group.GroupData()
         Catch ex As Exception
-            Dim eventLog As System.Diagnostics.EventLog = New System.Diagnostics.EventLog()
             System.Diagnostics.EventLog.WriteEntry(csSourceObject, ex.Message + vbCrLf + csStackTrace + ex.StackTrace)
             Throw ex
         End Try
@@ -99,7 +95,6 @@ Public Class Facade
         Try
             Return group.GroupSchema()
         Catch ex As Exception
-            Dim eventLog As System.Diagnostics.EventLog = New System.Diagnostics.EventLog()
             System.Diagnostics.EventLog.WriteEntry(csSourceObject, ex.Message + vbCrLf + csStackTrace + ex.StackTrace)
             Throw ex
         End Try
@@ -112,7 +107,6 @@ Public Class Facade
         Try
             Return group.RetrieveAnswers(UserId)
         Catch ex As Exception
-            Dim eventLog As System.Diagnostics.EventLog = New System.Diagnostics.EventLog()
             System.Diagnostics.EventLog.WriteEntry(csSourceObject, ex.Message + vbCrLf + csStackTrace + ex.StackTrace)
             Throw ex
         End Try
@@ -125,7 +119,6 @@ Public Class Facade
         Try
             Return group.StoreAnswers(Answers)
         Catch ex As Exception
-            Dim eventLog As System.Diagnostics.EventLog = New System.Diagnostics.EventLog()
             System.Diagnostics.EventLog.WriteEntry(csSourceObject, ex.Message + vbCrLf + csStackTrace + ex.StackTrace)
             Throw ex
         End Try
@@ -138,7 +131,6 @@ Public Class Facade
         Try
             Return group.AnswersSchema()
         Catch ex As Exception
-            Dim eventLog As System.Diagnostics.EventLog = New System.Diagnostics.EventLog()
             System.Diagnostics.EventLog.WriteEntry(csSourceObject, ex.Message + vbCrLf + csStackTrace + ex.StackTrace)
             Throw ex
         End Try

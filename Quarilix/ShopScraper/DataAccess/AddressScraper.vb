@@ -124,7 +124,7 @@ Public Class AddressScraper
                 'Initialise the state of the web request
                 ReqStates(i).AsyncObject = WebReqs(i)
                 ' Make an Asyn request
-                Dim result As IAsyncResult = WebReqs(i).BeginGetResponse(AddressOf RespCallback, ReqStates(i))
+                WebReqs(i).BeginGetResponse(AddressOf RespCallback, ReqStates(i))
             Catch ex As Exception
                 ' A request that fails to start still counts as finished, so the count can
                 ' reach NUMBEROFSITES.
@@ -142,7 +142,6 @@ Public Class AddressScraper
         ' ReadCallBack reads from.
         Dim req As WebRequest = CType(r.AsyncObject, WebRequest)
         Try
-            s = Nothing
             ' Get the Response
             Dim Resp As WebResponse = req.EndGetResponse(pResult)
             'Get Response stream
@@ -153,7 +152,7 @@ Public Class AddressScraper
             'It is important to call the EndGetResponse before calling
             ' begin read since BeginRead requires the stream and is encapsulated
             ' inside EndGetResponse
-            Dim iar As IAsyncResult = s.BeginRead(r.BufferRead, 0, 1024, AddressOf ReadCallBack, r)
+            s.BeginRead(r.BufferRead, 0, 1024, AddressOf ReadCallBack, r)
         Catch ex As Exception
             ' An HTTP error can still carry a response body. Its stream is handed to Done so
             ' it gets closed.
@@ -196,7 +195,7 @@ Public Class AddressScraper
 
                 'Ask for the next block of html which would invoke 
                 'this method again
-                Dim asynchronousResult As IAsyncResult = s.BeginRead(r.BufferRead, 0, 1024, AddressOf ReadCallBack, r)
+                s.BeginRead(r.BufferRead, 0, 1024, AddressOf ReadCallBack, r)
             Catch ex As Exception
                 r.Done(s, ex)
             End Try
