@@ -603,16 +603,16 @@ namespace RaltaZo
 					switch(Convert.ToInt16(Question.GetAttribute("TypeId")))
 					{
 						case (int)FieldType.Numeric :
-							AddDoubleField(Question, ValueCell, "JQF"+ "_" + Question.GetAttribute("Id"), DefaultValue);
+							AddDoubleField(Question, ValueCell, InputPrefix + "_" + Question.GetAttribute("Id"), DefaultValue);
 							break;
 						case (int)FieldType.Select :
-							AddSelectField(Question, ValueCell, "JQF"+ "_" + Question.GetAttribute("Id"), false, DefaultValue);
+							AddSelectField(Question, ValueCell, InputPrefix + "_" + Question.GetAttribute("Id"), false, DefaultValue);
 							break;
 						case (int)FieldType.SelectRange :
-							AddSelectField(Question, ValueCell, "JQF"+ "_" + Question.GetAttribute("Id"), true, DefaultValue);
+							AddSelectField(Question, ValueCell, InputPrefix + "_" + Question.GetAttribute("Id"), true, DefaultValue);
 							break;
 						case (int)FieldType.NumericBigger :
-							AddDoubleField(Question, ValueCell, "JQF"+ "_" + Question.GetAttribute("Id"), DefaultValue);
+							AddDoubleField(Question, ValueCell, InputPrefix + "_" + Question.GetAttribute("Id"), DefaultValue);
 							break;
 						// The "JQF1" field must come before "JQF2" in the cell. FillAnswers relies
 						// on meeting JQF1 first to carry the start value over to JQF2.
@@ -623,13 +623,13 @@ namespace RaltaZo
 							AddBetweenValidator(Question, ValueCell, "JQF1"+ "_" + Question.GetAttribute("Id"), "JQF2"+ "_" + Question.GetAttribute("Id"), ValidationDataType.Double);
 							break;
 						case (int)FieldType.NumericSmaller :
-							AddDoubleField(Question, ValueCell, "JQF"+ "_" + Question.GetAttribute("Id"), DefaultValue);
+							AddDoubleField(Question, ValueCell, InputPrefix + "_" + Question.GetAttribute("Id"), DefaultValue);
 							break;
 						case (int)FieldType.Date :
-							AddDateField(Question, ValueCell, "JQF"+ "_" + Question.GetAttribute("Id"), DefaultValue);
+							AddDateField(Question, ValueCell, InputPrefix + "_" + Question.GetAttribute("Id"), DefaultValue);
 							break;
 						case (int)FieldType.DateBigger :
-							AddDateField(Question, ValueCell, "JQF"+ "_" + Question.GetAttribute("Id"), DefaultValue);
+							AddDateField(Question, ValueCell, InputPrefix + "_" + Question.GetAttribute("Id"), DefaultValue);
 							break;
 						case (int)FieldType.DateBetween :
 							AddDateField(Question, ValueCell, "JQF1"+ "_" + Question.GetAttribute("Id"), DefaultMinValue);
@@ -638,10 +638,10 @@ namespace RaltaZo
 							AddBetweenValidator(Question, ValueCell, "JQF1"+ "_" + Question.GetAttribute("Id"), "JQF2"+ "_" + Question.GetAttribute("Id"), ValidationDataType.Date);
 							break;
 						case (int)FieldType.DateSmaller :
-							AddDateField(Question, ValueCell, "JQF"+ "_" + Question.GetAttribute("Id"), DefaultValue);
+							AddDateField(Question, ValueCell, InputPrefix + "_" + Question.GetAttribute("Id"), DefaultValue);
 							break;
 						default :
-							AddTextField(Question, ValueCell, "JQF"+ "_" + Question.GetAttribute("Id"), DefaultValue);
+							AddTextField(Question, ValueCell, InputPrefix + "_" + Question.GetAttribute("Id"), DefaultValue);
 							break;
 					}
 					QuestionRow.Cells.Add(ValueCell);
