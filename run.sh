@@ -8,7 +8,8 @@ cd "$top"
 
 dotnet build Enterprise.sln -nologo -v q
 
-for script in */App_Data/*.sql Quarilix/*/*/App_Data/*.sql; do
+shopt -s globstar
+for script in **/App_Data/*.sql; do
   rm -f "${script%.sql}.db"
   sqlite3 "${script%.sql}.db" < "$script"
 done
